@@ -125,37 +125,25 @@ Public Class clsGridList
         End Set
     End Property
 
-    Public Property FontBoldMatrix(ByVal Row As Integer, ByVal Col As Integer) As Boolean
-        Get
-            Return Me.Cell(Row, Col).Bold
-        End Get
+    Public WriteOnly Property FontBoldMatrix(ByVal Row As Integer, ByVal Col As Integer) As Boolean
         Set(ByVal Value As Boolean)
             Me.Cell(Row, Col).Bold = Value
         End Set
     End Property
 
-    Public Property TextUnderlineMatrix(ByVal Row As Integer, ByVal Col As Integer) As Boolean
-        Get
-            Return Me.Cell(Row, Col).Underline
-        End Get
+    Public WriteOnly Property TextUnderlineMatrix(ByVal Row As Integer, ByVal Col As Integer) As Boolean
         Set(ByVal Value As Boolean)
             Me.Cell(Row, Col).Underline = Value
         End Set
     End Property
 
-    Public Property TextAlignMatrix(ByVal Row As Integer, ByVal Col As Integer) As TextAlign
-        Get
-            Return Me.Cell(Row, Col).Align
-        End Get
+    Public WriteOnly Property TextAlignMatrix(ByVal Row As Integer, ByVal Col As Integer) As TextAlign
         Set(ByVal Value As TextAlign)
             Me.Cell(Row, Col).Align = Value
         End Set
     End Property
 
-    Public Property MergeColumnMatrix(ByVal Row As Integer, ByVal Col As Integer) As Integer
-        Get
-            Return Me.Cell(Row, Col).Merge
-        End Get
+    Public WriteOnly Property MergeColumnMatrix(ByVal Row As Integer, ByVal Col As Integer) As Integer
         Set(ByVal Value As Integer)
             Me.Cell(Row, Col).Merge = Value
         End Set
