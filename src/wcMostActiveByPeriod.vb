@@ -670,10 +670,10 @@ Public Class wcMostActiveByPeriod
                     End If
                 Next
             Next
-
-            Me.FlagDo = True
         Catch ex As Exception
             RaiseEvent SendErrorMsg("Sub SetFontColor ", ex.Message)
+        Finally
+            Me.FlagDo = True
         End Try
     End Sub
 
@@ -710,20 +710,23 @@ Public Class wcMostActiveByPeriod
 
     ''' <summary>
     ''' Blanks rows 2 to Rows + 1 of grid k and empties both collections of list k. The timer can
-    ''' call this from its own thread, so the repaint goes through Invoke.
+    ''' call this from its own thread, so it waits for a DataIn under way to finish, and the repaint
+    ''' goes through Invoke.
     ''' </summary>
     Private Sub ClearDataAtCol(ByVal k As Byte)
         Try
             Dim oGrid As clsGridList.clsGridList = Me.oListsOfGridList.oGrids(k)
 
-            For i As Integer = Me.m_Row + 1 To 2 Step -1
-                oGrid.TextMatrix(i, 1) = ""
-                oGrid.TextMatrix(i, 2) = ""
-                oGrid.TextMatrix(i, 3) = ""
-            Next
+            SyncLock Me.oListofSymbols
+                For i As Integer = Me.m_Row + 1 To 2 Step -1
+                    oGrid.TextMatrix(i, 1) = ""
+                    oGrid.TextMatrix(i, 2) = ""
+                    oGrid.TextMatrix(i, 3) = ""
+                Next
 
-            Me.oListofSymbols(k).Symbols.Clear()
-            Me.oListofSymbols(k).dictSymbols.Clear()
+                Me.oListofSymbols(k).Symbols.Clear()
+                Me.oListofSymbols(k).dictSymbols.Clear()
+            End SyncLock
 
             If bLoaded Then
                 Me.Invoke(New ClearAtColHandler(AddressOf ClearAtColProcess))
@@ -806,7 +809,7 @@ Public Class wcMostActiveByPeriod
                 oGrid = Me.oListsOfGridList.oGrids(i)
                 Dim oHead As clsGridList.clsGridList = Me.oListsOfGridList.oHeads(i)
                 oGrid.FontName = Me.m_FontName
-                oHead.FontName = CStr(10)
+                oHead.FontName = Me.m_FontName
             Next
 
             Dim oFont As Font = New Font(Me.m_FontName, 8, FontStyle.Bold)
@@ -1169,12 +1172,13 @@ Public Class wcMostActiveByPeriod
     End Sub
 
     ''' <summary>
-    ''' Creates one Graphics for PictureBox1 and hands it to all eight grids. SetSizeControl and
-    ''' SetMinWidthColumn measure text with it, so it must exist before they run. Resize calls this
-    ''' again after the box changes size.
+    ''' Creates one Graphics for PictureBox1, disposing the one before, and hands it to all eight
+    ''' grids. SetSizeControl and SetMinWidthColumn measure text with it, so it must exist before
+    ''' they run. Resize calls this again after the box changes size.
     ''' </summary>
     Private Sub GetDC()
         Try
+            If Not Me.gDC Is Nothing Then Me.gDC.Dispose()
             Me.gDC = Graphics.FromHwnd(Me.PictureBox1.Handle)
 
             For i As Byte = 0 To Me.oListsOfGridList.oGrids.Count - 1
@@ -1585,9 +1589,10 @@ Public Class wcMostActiveByPeriod
     ''' message is still being applied. Only messages of type "LE" are used.
     ''' </summary>
     Public Sub DataIn(ByVal Text As String)
-        Try
-            If Text = "" OrElse Not FlagDo OrElse Not bStopAuth Then Exit Sub
+        ' Outside the Try, so a dropped message does not run the Finally below.
+        If Text = "" OrElse Not FlagDo OrElse Not bStopAuth Then Exit Sub
 
+        Try
             oMsg = New Message
             oMsg.DataInMsg(Text)
 
@@ -1600,10 +1605,12 @@ Public Class wcMostActiveByPeriod
             End If
 
             ' The same message updates all four periods in order 0 to 3. SortData redraws only
-            ' after the last one.
-            For g As Byte = 0 To Me.oListsOfGridList.oGrids.Count - 1
-                Call Me.SortData(Text, g)
-            Next
+            ' after the last one. The lock keeps ClearDataAtCol out of the lists meanwhile.
+            SyncLock Me.oListofSymbols
+                For g As Byte = 0 To Me.oListsOfGridList.oGrids.Count - 1
+                    Call Me.SortData(Text, g)
+                Next
+            End SyncLock
         Catch ex As Exception
             RaiseEvent SendErrorMsg("Sub DataIn ", ex.Message)
         Finally

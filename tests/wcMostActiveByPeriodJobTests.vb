@@ -57,6 +57,20 @@ Public Class wcMostActiveByPeriodJobTests
             Assert.Equal("", oHost.Column(1, 1))
             Assert.Equal("AAA", oHost.Column(0, 1))
             Assert.Equal("Min(s) - 00:05:00 Min(s)", oHost.Child("lbMin2").Text)
+
+            ' The example host feeds from its own thread; a table cleared meanwhile must not break
+            ' the message being applied.
+            Dim oFeed As Threading.Thread = New Threading.Thread(Sub()
+                                                                     For i As Integer = 1 To 3000
+                                                                         oHost.Ctl.DataIn(clsHost.LE("S" & (i Mod 50), 10, dblVolume:=i))
+                                                                     Next
+                                                                 End Sub)
+            oFeed.Start()
+            Do While oFeed.IsAlive
+                oHost.Ctl.PeriodValue1 = If(oHost.Ctl.PeriodValue1 = 6, 7, 6)
+            Loop
+
+            Assert.Empty(oHost.lstEvents.FindAll(Function(s) s.StartsWith("SendErrorMsg")))
         End Using
     End Sub
 

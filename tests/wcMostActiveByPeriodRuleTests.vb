@@ -98,9 +98,15 @@ Public Class wcMostActiveByPeriodRuleTests
     End Sub
 
     <Fact>
-    Public Sub DataIn_DropsEmptyTextOtherTypesAndLinesWhileStopAuthIsFalse()
+    Public Sub DataIn_DropsEmptyTextOtherTypesAndLinesWhileStopAuthIsFalseOrARebuildRuns()
         Using oHost As clsHost = New clsHost
+            Dim oFlagDo As FieldInfo = GetType(wcMostActiveByPeriod).GetField("FlagDo", BindingFlags.Instance Or BindingFlags.NonPublic)
+
             oHost.Feed("", "IX|SET|1400|1398|2|100|0|-|100|-|0|0|-")
+            ' A rebuild holds FlagDo False while it runs; every line meanwhile is dropped.
+            oFlagDo.SetValue(oHost.Ctl, False)
+            oHost.Feed(clsHost.LE("AAA", 10), clsHost.LE("BBB", 10))
+            oFlagDo.SetValue(oHost.Ctl, True)
             oHost.Ctl.StopAuth = False
             oHost.Feed(clsHost.LE("AAA", 10))
 
