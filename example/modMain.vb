@@ -74,8 +74,8 @@ Module modMain
         Console.WriteLine("MouseOverColumn " & strColumn)
     End Sub
 
-    Private Sub m_Control_MouseLeaveColumn(ByVal bTooltimActive As Boolean) Handles m_Control.MouseLeaveColumn
-        Console.WriteLine("MouseLeaveColumn " & bTooltimActive)
+    Private Sub m_Control_MouseLeaveColumn(ByVal bToolTipActive As Boolean) Handles m_Control.MouseLeaveColumn
+        Console.WriteLine("MouseLeaveColumn " & bToolTipActive)
     End Sub
 
     Private Sub m_Control_Actived() Handles m_Control.Actived

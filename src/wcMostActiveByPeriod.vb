@@ -22,7 +22,7 @@ Public Class wcMostActiveByPeriod
     Public Event Drag(ByVal strSymbol As String, ByVal Color As System.Drawing.Color)
     Public Event Actived()
     Public Event MouseOverColumn(ByVal strColumn As String)
-    Public Event MouseLeaveColumn(ByVal bTooltimActive As Boolean)
+    Public Event MouseLeaveColumn(ByVal bToolTipActive As Boolean)
     Public Event SendErrorMsg(ByVal SubName As String, ByVal ErrorMsg As String)
     ''' <summary>
     ''' MostActiveByPeriod is "MostActiveTrade", "MostActiveValue" or "MostActiveVolume", and the
@@ -1576,7 +1576,7 @@ Public Class wcMostActiveByPeriod
     ''' <summary>
     ''' Used to write the countdown date and time in a fixed format.
     ''' </summary>
-    Private oGolobalCulture As System.Globalization.CultureInfo = New Globalization.CultureInfo("en-GB")
+    Private oGlobalCulture As System.Globalization.CultureInfo = New Globalization.CultureInfo("en-GB")
     ''' <summary>
     ''' True when DataIn may apply feed messages. Rebuilds and recolours set it False to keep feed
     ''' updates out while they run.
@@ -2545,9 +2545,9 @@ Public Class wcMostActiveByPeriod
                     ' The time left is read as a clock time on today's date and moved back one
                     ' second, so "00:01:00" becomes "00:00:59". The date and the result are
                     ' written with en-GB so the text does not depend on the user's culture.
-                    timeHour = CDate(timeHour.ToString("yyyy-MM-dd", oGolobalCulture) & " " & Me.strTime1)
+                    timeHour = CDate(timeHour.ToString("yyyy-MM-dd", oGlobalCulture) & " " & Me.strTime1)
                     timeHour = timeHour.AddSeconds(-1)
-                    strRet = timeHour.ToString("HH:mm:ss", oGolobalCulture)
+                    strRet = timeHour.ToString("HH:mm:ss", oGlobalCulture)
                     ' Each part is padded to two digits, so the "00:00:00" comparisons above match
                     ' exactly.
                     Me.strTime1 = Me.CheckFormatTime(strRet)
@@ -2569,9 +2569,9 @@ Public Class wcMostActiveByPeriod
                     Call Me.SetTime2(False)
                 Else
                     timeHour = Now
-                    timeHour = CDate(timeHour.ToString("yyyy-MM-dd", oGolobalCulture) & " " & Me.strTime2)
+                    timeHour = CDate(timeHour.ToString("yyyy-MM-dd", oGlobalCulture) & " " & Me.strTime2)
                     timeHour = timeHour.AddSeconds(-1)
-                    strRet = timeHour.ToString("HH:mm:ss", oGolobalCulture)
+                    strRet = timeHour.ToString("HH:mm:ss", oGlobalCulture)
                     Me.strTime2 = Me.CheckFormatTime(strRet)
                 End If
             Catch ex As Exception
@@ -2591,9 +2591,9 @@ Public Class wcMostActiveByPeriod
                     Call Me.SetTime3(False)
                 Else
                     timeHour = Now
-                    timeHour = CDate(timeHour.ToString("yyyy-MM-dd", oGolobalCulture) & " " & Me.strTime3)
+                    timeHour = CDate(timeHour.ToString("yyyy-MM-dd", oGlobalCulture) & " " & Me.strTime3)
                     timeHour = timeHour.AddSeconds(-1)
-                    strRet = timeHour.ToString("HH:mm:ss", oGolobalCulture)
+                    strRet = timeHour.ToString("HH:mm:ss", oGlobalCulture)
                     Me.strTime3 = Me.CheckFormatTime(strRet)
                 End If
             Catch ex As Exception
@@ -2613,9 +2613,9 @@ Public Class wcMostActiveByPeriod
                     Call Me.SetTime4(False)
                 Else
                     timeHour = Now
-                    timeHour = CDate(timeHour.ToString("yyyy-MM-dd", oGolobalCulture) & " " & Me.strTime4)
+                    timeHour = CDate(timeHour.ToString("yyyy-MM-dd", oGlobalCulture) & " " & Me.strTime4)
                     timeHour = timeHour.AddSeconds(-1)
-                    strRet = timeHour.ToString("HH:mm:ss", oGolobalCulture)
+                    strRet = timeHour.ToString("HH:mm:ss", oGlobalCulture)
                     Me.strTime4 = Me.CheckFormatTime(strRet)
                 End If
             Catch ex As Exception
@@ -3078,9 +3078,9 @@ Public Class wcMostActiveByPeriod
             ' never reaches the box. With MaxLength 3 from the designer, typed periods are whole
             ' minutes up to 999.
             Dim strKeyChar() As Char = New Char() {"0"c, "1"c, "2"c, "3"c, "4"c, "5"c, "6"c, "7"c, "8"c, "9"c, Convert.ToChar(Keys.Back), Convert.ToChar(Keys.Enter)}
-            Dim intblonk As Integer = Array.IndexOf(strKeyChar, e.KeyChar)
+            Dim intKeyIndex As Integer = Array.IndexOf(strKeyChar, e.KeyChar)
 
-            If intblonk <> -1 Then
+            If intKeyIndex <> -1 Then
                 If CStr(e.KeyChar) <> "." OrElse InStr(CType(sender, TextBox).Text, ".", CompareMethod.Binary) <= 0 Then
                     Return
                 End If

@@ -141,7 +141,7 @@ Public Class clsHost
         Me.lstEvents.Add("MouseOverColumn " & strColumn)
     End Sub
 
-    Private Sub Ctl_MouseLeaveColumn(ByVal bTooltimActive As Boolean) Handles Ctl.MouseLeaveColumn
+    Private Sub Ctl_MouseLeaveColumn(ByVal bToolTipActive As Boolean) Handles Ctl.MouseLeaveColumn
         Me.lstEvents.Add("MouseLeaveColumn")
     End Sub
 
