@@ -239,7 +239,7 @@ Public Class wcMostActiveByPeriod
             Return Me.m_PeriodValue1
         End Get
         Set(ByVal Val As Double)
-            Dim iType As String = ""
+            Dim strType As String = ""
 
             If Me.m_PeriodValue1 <> Val Then
                 Me.m_PeriodValue1 = Val
@@ -247,14 +247,14 @@ Public Class wcMostActiveByPeriod
                 If Me.bLoaded Then
                     Select Case Me.m_MostActiveType
                         Case MostActType.Trade
-                            iType = "MostActiveTrade"
+                            strType = "MostActiveTrade"
                         Case MostActType.Value
-                            iType = "MostActiveValue"
+                            strType = "MostActiveValue"
                         Case MostActType.Volume
-                            iType = "MostActiveVolume"
+                            strType = "MostActiveVolume"
                     End Select
 
-                    RaiseEvent ItemChange(iType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
+                    RaiseEvent ItemChange(strType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
                 End If
 
                 If Me.bLoaded Then
@@ -271,7 +271,7 @@ Public Class wcMostActiveByPeriod
             Return Me.m_PeriodValue2
         End Get
         Set(ByVal Val As Double)
-            Dim iType As String = ""
+            Dim strType As String = ""
 
             If Me.m_PeriodValue2 <> Val Then
                 Me.m_PeriodValue2 = Val
@@ -279,14 +279,14 @@ Public Class wcMostActiveByPeriod
                 If Me.bLoaded Then
                     Select Case Me.m_MostActiveType
                         Case MostActType.Trade
-                            iType = "MostActiveTrade"
+                            strType = "MostActiveTrade"
                         Case MostActType.Value
-                            iType = "MostActiveValue"
+                            strType = "MostActiveValue"
                         Case MostActType.Volume
-                            iType = "MostActiveVolume"
+                            strType = "MostActiveVolume"
                     End Select
 
-                    RaiseEvent ItemChange(iType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
+                    RaiseEvent ItemChange(strType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
                 End If
 
                 If Me.bLoaded Then
@@ -303,7 +303,7 @@ Public Class wcMostActiveByPeriod
             Return Me.m_PeriodValue3
         End Get
         Set(ByVal Val As Double)
-            Dim iType As String = ""
+            Dim strType As String = ""
 
             If Me.m_PeriodValue3 <> Val Then
                 Me.m_PeriodValue3 = Val
@@ -311,14 +311,14 @@ Public Class wcMostActiveByPeriod
                 If Me.bLoaded Then
                     Select Case Me.m_MostActiveType
                         Case MostActType.Trade
-                            iType = "MostActiveTrade"
+                            strType = "MostActiveTrade"
                         Case MostActType.Value
-                            iType = "MostActiveValue"
+                            strType = "MostActiveValue"
                         Case MostActType.Volume
-                            iType = "MostActiveVolume"
+                            strType = "MostActiveVolume"
                     End Select
 
-                    RaiseEvent ItemChange(iType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
+                    RaiseEvent ItemChange(strType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
                 End If
 
                 If Me.bLoaded Then
@@ -335,7 +335,7 @@ Public Class wcMostActiveByPeriod
             Return Me.m_PeriodValue4
         End Get
         Set(ByVal Val As Double)
-            Dim iType As String = ""
+            Dim strType As String = ""
 
             If Me.m_PeriodValue4 <> Val Then
                 Me.m_PeriodValue4 = Val
@@ -343,14 +343,14 @@ Public Class wcMostActiveByPeriod
                 If Me.bLoaded Then
                     Select Case Me.m_MostActiveType
                         Case MostActType.Trade
-                            iType = "MostActiveTrade"
+                            strType = "MostActiveTrade"
                         Case MostActType.Value
-                            iType = "MostActiveValue"
+                            strType = "MostActiveValue"
                         Case MostActType.Volume
-                            iType = "MostActiveVolume"
+                            strType = "MostActiveVolume"
                     End Select
 
-                    RaiseEvent ItemChange(iType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
+                    RaiseEvent ItemChange(strType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
                 End If
 
                 If Me.bLoaded Then
@@ -372,7 +372,7 @@ Public Class wcMostActiveByPeriod
             Return Me.m_MostActiveType
         End Get
         Set(ByVal Val As MostActType)
-            Dim iType As String = ""
+            Dim strType As String = ""
 
             If Me.m_MostActiveType <> Val Then
                 Me.m_MostActiveType = Val
@@ -380,14 +380,14 @@ Public Class wcMostActiveByPeriod
                 If Me.bLoaded Then
                     Select Case Me.m_MostActiveType
                         Case MostActType.Trade
-                            iType = "MostActiveTrade"
+                            strType = "MostActiveTrade"
                         Case MostActType.Value
-                            iType = "MostActiveValue"
+                            strType = "MostActiveValue"
                         Case MostActType.Volume
-                            iType = "MostActiveVolume"
+                            strType = "MostActiveVolume"
                     End Select
 
-                    RaiseEvent ItemChange(iType, Me.PeriodValue1, Me.PeriodValue2, Me.PeriodValue3, Me.PeriodValue4)
+                    RaiseEvent ItemChange(strType, Me.PeriodValue1, Me.PeriodValue2, Me.PeriodValue3, Me.PeriodValue4)
                 End If
 
                 If Me.bLoaded Then
@@ -586,19 +586,19 @@ Public Class wcMostActiveByPeriod
         Me.tbSetTime3.Text = CStr(Me.m_PeriodValue3)
         Me.tbSetTime4.Text = CStr(Me.m_PeriodValue4)
 
-        Dim iType As String = ""
+        Dim strType As String = ""
 
         If Me.bLoaded Then
             Select Case Me.m_MostActiveType
                 Case MostActType.Trade
-                    iType = "MostActiveTrade"
+                    strType = "MostActiveTrade"
                 Case MostActType.Value
-                    iType = "MostActiveValue"
+                    strType = "MostActiveValue"
                 Case MostActType.Volume
-                    iType = "MostActiveVolume"
+                    strType = "MostActiveVolume"
             End Select
 
-            RaiseEvent ItemChange(iType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
+            RaiseEvent ItemChange(strType, Me.m_PeriodValue1, Me.m_PeriodValue2, Me.m_PeriodValue3, Me.m_PeriodValue4)
         End If
 
         For Each i As clsGridList.clsGridList In Me.oListsOfGridList.oGrids
@@ -1237,9 +1237,9 @@ Public Class wcMostActiveByPeriod
     End Sub
 
     Private Sub SetFontHeaderColor()
-        For iCol As Byte = 0 To Me.oListsOfGridList.oHeads.Count - 1
+        For k As Byte = 0 To Me.oListsOfGridList.oHeads.Count - 1
             For jCol As Byte = 1 To arrColTrade.Length - 1
-                Call Me.RefreshFontColor(1, jCol, Me.m_FontHeaderColor, iCol)
+                Call Me.RefreshFontColor(1, jCol, Me.m_FontHeaderColor, k)
             Next
         Next
     End Sub
@@ -1269,8 +1269,8 @@ Public Class wcMostActiveByPeriod
 
         Dim oHead As clsGridList.clsGridList
 
-        For iCol As Byte = 0 To Me.oListsOfGridList.oHeads.Count - 1
-            oHead = Me.oListsOfGridList.oHeads(iCol)
+        For k As Byte = 0 To Me.oListsOfGridList.oHeads.Count - 1
+            oHead = Me.oListsOfGridList.oHeads(k)
             For jCol As Byte = 1 To arrColTrade.Length - 1
                 oHead.BackColorMatrix(1, jCol) = Me.m_SubHeaderBgColor
             Next
@@ -1628,7 +1628,7 @@ Public Class wcMostActiveByPeriod
     ''' </summary>
     Private Sub SortData(ByVal Text As String, ByVal k As Byte)
         Try
-            Dim oSymbol As String = Me.oMsg.GetValue(Message.SET_LE.ID)
+            Dim strSymbol As String = Me.oMsg.GetValue(Message.SET_LE.ID)
 
             '----------------------------------------------------
             Select Case Me.m_MostActiveType
@@ -1638,14 +1638,14 @@ Public Class wcMostActiveByPeriod
                 ' the Value(K฿) column.
                 Case MostActType.Value
 
-                    If Me.oListofSymbols(k).CheckSymbolInList(oSymbol) Then
+                    If Me.oListofSymbols(k).CheckSymbolInList(strSymbol) Then
                         Dim oTmpSymbol As clsSymbol = Nothing
                         Dim index As Integer = 0
-                        index = Me.oListofSymbols(k).FindIndex(oSymbol)
+                        index = Me.oListofSymbols(k).FindIndex(strSymbol)
                         oTmpSymbol = Me.oListofSymbols(k).Symbols(index)
 
                         With oTmpSymbol
-                            .Symbol = oSymbol
+                            .Symbol = strSymbol
                             '-----------------------------
                             .Last = ChkVal(Me.oMsg.GetValue(Message.SET_LE.Last))
                             '-----------------------------
@@ -1683,7 +1683,7 @@ Public Class wcMostActiveByPeriod
                         Dim oTmpSymbol As clsSymbol = New clsSymbol
 
                         With oTmpSymbol
-                            .Symbol = oSymbol
+                            .Symbol = strSymbol
                             '-----------------------------
                             .Last = ChkVal(Me.oMsg.GetValue(Message.SET_LE.Last))
                             '-----------------------------
@@ -1723,14 +1723,14 @@ Public Class wcMostActiveByPeriod
                 ' add 800. Value holds only this tick's size times price.
                 Case MostActType.Volume
 
-                    If Me.oListofSymbols(k).CheckSymbolInList(oSymbol) Then
+                    If Me.oListofSymbols(k).CheckSymbolInList(strSymbol) Then
                         Dim oTmpSymbol As clsSymbol = Nothing
                         Dim index As Integer = 0
-                        index = Me.oListofSymbols(k).FindIndex(oSymbol)
+                        index = Me.oListofSymbols(k).FindIndex(strSymbol)
                         oTmpSymbol = Me.oListofSymbols(k).Symbols(index)
 
                         With oTmpSymbol
-                            .Symbol = oSymbol
+                            .Symbol = strSymbol
                             '-----------------------------
                             .Last = ChkVal(Me.oMsg.GetValue(Message.SET_LE.Last))
                             '-----------------------------
@@ -1762,7 +1762,7 @@ Public Class wcMostActiveByPeriod
                         Dim oTmpSymbol As clsSymbol = New clsSymbol
 
                         With oTmpSymbol
-                            .Symbol = oSymbol
+                            .Symbol = strSymbol
                             '-----------------------------
                             .Last = ChkVal(Me.oMsg.GetValue(Message.SET_LE.Last))
                             '-----------------------------
@@ -1799,14 +1799,14 @@ Public Class wcMostActiveByPeriod
                 ' was cleared. Volume and Value describe only the latest tick.
                 Case MostActType.Trade
 
-                    If Me.oListofSymbols(k).CheckSymbolInList(oSymbol) Then
+                    If Me.oListofSymbols(k).CheckSymbolInList(strSymbol) Then
                         Dim oTmpSymbol As clsSymbol = Nothing
                         Dim index As Integer = 0
-                        index = Me.oListofSymbols(k).FindIndex(oSymbol)
+                        index = Me.oListofSymbols(k).FindIndex(strSymbol)
                         oTmpSymbol = Me.oListofSymbols(k).Symbols(index)
 
                         With oTmpSymbol
-                            .Symbol = oSymbol
+                            .Symbol = strSymbol
                             '-----------------------------
                             .Last = ChkVal(Me.oMsg.GetValue(Message.SET_LE.Last))
                             '-----------------------------
@@ -1840,7 +1840,7 @@ Public Class wcMostActiveByPeriod
                         Dim oTmpSymbol As clsSymbol = New clsSymbol
 
                         With oTmpSymbol
-                            .Symbol = oSymbol
+                            .Symbol = strSymbol
                             '-----------------------------
                             .Last = ChkVal(Me.oMsg.GetValue(Message.SET_LE.Last))
                             '-----------------------------
@@ -2220,9 +2220,9 @@ Public Class wcMostActiveByPeriod
         Dim oHead As clsGridList.clsGridList = Nothing
 
         Try
-            For iRow As Byte = 0 To 3
-                oHead = Me.oListsOfGridList.oHeads(iRow)
-                oGrid = Me.oListsOfGridList.oGrids(iRow)
+            For k As Byte = 0 To 3
+                oHead = Me.oListsOfGridList.oHeads(k)
+                oGrid = Me.oListsOfGridList.oGrids(k)
                 For iCol As Byte = 1 To arrColValue.Length - 1
                     Select Case Me.m_MostActiveType
                         Case MostActType.Trade
@@ -2368,7 +2368,7 @@ Public Class wcMostActiveByPeriod
     ''' error the default "00:00:00" is returned.
     ''' </summary>
     Private Function CalculateMinute(ByVal intMinute As Integer) As String
-        Dim strHour As String = "00:00:00"
+        Dim strTime As String = "00:00:00"
 
         Try
             Dim DblHour As Double = (intMinute * 60 / 60 / 60)
@@ -2390,18 +2390,18 @@ Public Class wcMostActiveByPeriod
                     strMinute = "0" & strMinute
                 End If
 
-                strHour = i & ":" & strMinute & ":" & "00"
+                strTime = i & ":" & strMinute & ":" & "00"
             Else
                 i = CStr(CInt(DblHour))
                 If i.Length < 2 Then
                     i = "0" & i
                 End If
-                strHour = i & ":" & "00" & ":" & "00"
+                strTime = i & ":" & "00" & ":" & "00"
             End If
         Catch ex As Exception
 
         End Try
-        Return strHour
+        Return strTime
     End Function
 
     ''' <summary>
