@@ -225,7 +225,7 @@ Public Class wcMostActiveByPeriod
         End Get
         Set(ByVal Val As Byte)
             If Me.m_Row <> Val Then
-                Me.m_Row = CInt(Val)
+                Me.m_Row = Val
             End If
         End Set
     End Property
@@ -961,7 +961,6 @@ Public Class wcMostActiveByPeriod
     ''' </summary>
     Private Sub PictureBox1_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseDoubleClick
         Try
-            Dim i As Integer = 0
             Dim m As Integer = 0
             Dim n As Integer = 0
 
@@ -974,8 +973,6 @@ Public Class wcMostActiveByPeriod
                 ElseIf m > 1 AndAlso n = 2 AndAlso oGrid.TextMatrix(1, 2) = "Last" AndAlso oGrid.TextMatrix(m, n) <> "" Then
                     RaiseEvent DoubleClickColumn(oGrid.TextMatrix(m, 1), CByte(m), CByte(n))
                 End If
-
-                i = i + 1
             Next
         Catch ex As Exception
             RaiseEvent SendErrorMsg("Sub PictureBox1_MouseDoubleClick ", ex.Message)
@@ -1251,10 +1248,10 @@ Public Class wcMostActiveByPeriod
         For k As Byte = 0 To Me.oListsOfGridList.oHeads.Count - 1
             For j As Byte = 1 To arrColTrade.Length - 1
                 If j <> 2 Then
-                    Call Me.RefreshBgColor(1, j, Me.m_HeaderBgColor, CByte(k))
+                    Call Me.RefreshBgColor(1, j, Me.m_HeaderBgColor, k)
                 Else
                     If Me.oListsOfGridList.oGrids(k).TextMatrix(1, 2) = "Last" Then
-                        Call Me.RefreshBgColor(1, j, Me.m_HeaderBgColor, CByte(k))
+                        Call Me.RefreshBgColor(1, j, Me.m_HeaderBgColor, k)
                     End If
                 End If
             Next
@@ -1562,8 +1559,6 @@ Public Class wcMostActiveByPeriod
         Try
             If Value = "" OrElse Not IsNumeric(Value) Then
                 Value = 0
-            Else
-                Value = Value
             End If
 
             Return Value
@@ -2081,7 +2076,7 @@ Public Class wcMostActiveByPeriod
             If oGrid.ForeColorMatrix(Row, Col) <> Color Then
                 Call Me.GetDC()
                 oGrid.ForeColorMatrix(Row, Col) = Color
-                oGrid.DrawCell(CInt(Row), CInt(Col), Me.gDC)
+                oGrid.DrawCell(Row, Col, Me.gDC)
             End If
         Catch ex As Exception
             RaiseEvent SendErrorMsg("Sub RefreshFontColor ", ex.Message)
@@ -2099,7 +2094,7 @@ Public Class wcMostActiveByPeriod
             If oGrid.BackColorMatrix(Row, Col) <> Color Then
                 Call Me.GetDC()
                 oGrid.BackColorMatrix(Row, Col) = Color
-                oGrid.DrawCell(CInt(Row), CInt(Col), Me.gDC)
+                oGrid.DrawCell(Row, Col, Me.gDC)
             End If
         Catch ex As Exception
             RaiseEvent SendErrorMsg("Sub RefreshBgColor ", ex.Message)
@@ -2197,7 +2192,7 @@ Public Class wcMostActiveByPeriod
     Private Sub SetMinWidthColumn()
         Dim oSize As SizeF
 
-        Dim oFont As Object = New Font(Me.m_FontName, CSng(Me.m_FontSize))
+        Dim oFont As Font = New Font(Me.m_FontName, Me.m_FontSize)
         Dim i As Integer = 0
 
         Try
@@ -2293,14 +2288,11 @@ Public Class wcMostActiveByPeriod
     End Sub
 
     ''' <summary>
-    ''' InStr gives the position of the dot, or 0 when there is none. Converting that to Boolean is
-    ''' False only for 0.
+    ''' InStr gives the position of the dot, or 0 when there is none.
     ''' </summary>
     Private Function CheckDot(ByVal Val As String) As Boolean
         Try
-            Dim strDot As String = "."
-
-            If CStr(InStr(Val, strDot, CompareMethod.Binary)) Then
+            If InStr(Val, ".", CompareMethod.Binary) > 0 Then
                 Return True
             Else
                 Return False
@@ -2523,7 +2515,6 @@ Public Class wcMostActiveByPeriod
             Dim timeHour As DateTime
 
             Try
-                strRet = ""
                 strRet = Me.strTime1
 
                 ' At "00:00:00" the period is over. The column's rows and symbol list are cleared,
@@ -2557,7 +2548,6 @@ Public Class wcMostActiveByPeriod
             End Try
 
             Try
-                strRet = ""
                 strRet = Me.strTime2
 
                 If strRet.Trim.ToUpper = "00:00:00" Then
@@ -2579,7 +2569,6 @@ Public Class wcMostActiveByPeriod
             End Try
 
             Try
-                strRet = ""
                 strRet = Me.strTime3
 
                 If strRet.Trim.ToUpper = "00:00:00" Then
@@ -2601,7 +2590,6 @@ Public Class wcMostActiveByPeriod
             End Try
 
             Try
-                strRet = ""
                 strRet = Me.strTime4
 
                 If strRet.Trim.ToUpper = "00:00:00" Then
